@@ -92,7 +92,7 @@ Module CurveFitting
 
         Dim Der As FractionsMatrix
         Der = LHS.Inverse * RHS
-        Dim Derivatives As New Matrix(Der.Rows, Der.Cols)
+        Dim Derivatives As New FractionsMatrix(Der.Rows, Der.Cols)
         For i As Integer = 0 To Der.Rows - 1
             For k As Integer = 0 To Der.Cols - 1
                 Derivatives(i, k) = LHS.Inverse(i, k).todouble

@@ -1,0 +1,31 @@
+Imports System.Numerics
+Imports Xunit
+
+Public Class FractionTests
+
+    <Fact>
+    Public Sub ArithmeticIsExactAndReduced()
+        Dim half As New Fraction(1, 2)
+        Dim third As New Fraction(1, 3)
+
+        Assert.Equal("5/6", (half + third).ToString())
+        Assert.Equal("1/6", (half - third).ToString())
+        Assert.Equal("1/6", (half * third).ToString())
+        Assert.Equal("3/2", (half / third).ToString())
+        Assert.Equal("8/27", (New Fraction(2, 3) ^ 3).ToString())
+        Assert.Equal("3/2", New Fraction(6, 4).ToString())
+        Assert.Equal("4", New Fraction(8, 2).ToString())
+        Assert.Equal(0.625, New Fraction(5, 8).ToDouble())
+        Assert.Equal(1.25, New Fraction(1.25D).ToDouble())
+        Assert.Equal(-0.75, New Fraction(-0.75).ToDouble())
+    End Sub
+
+    <Fact>
+    Public Sub SignsMoveToTheNumerator()
+        Assert.Equal("-1/2", New Fraction(2, -4).ToString())
+        Assert.Equal("-2/3", (New Fraction(1, 2) / New Fraction(-3, 4)).ToString())
+        Assert.Equal("-1/3", (-New Fraction(1, 3)).ToString())
+        Assert.Equal("0", New Fraction(BigInteger.Zero, New BigInteger(7)).ToString())
+    End Sub
+
+End Class
