@@ -222,6 +222,13 @@ Public Structure FractionsMatrix
             End If
 
             For K As Integer = 0 To Rows - 2
+                ' A zero pivot at (K,K), compared as Double, abandons this attempt and moves on to
+                ' the next J.
+                If SortByValue(m, resv, K).ToDouble = 0 Then
+                    skipcycle = True
+                    Exit For
+                End If
+
                 For I As Integer = K + 1 To Rows - 1
                     resta = m(I, K) / m(K, K)
 
@@ -232,13 +239,6 @@ Public Structure FractionsMatrix
 
                     resv(I, 0) -= resta * resv(K, 0)
                 Next
-
-                ' A zero pivot at (K,K), compared as Double, abandons this attempt and moves on to
-                ' the next J.
-                If SortByValue(m, resv, K).ToDouble = 0 Then
-                    skipcycle = True
-                    Exit For
-                End If
             Next
 
             If Not skipcycle Then
@@ -305,6 +305,11 @@ Public Structure FractionsMatrix
             End If
 
             For K As Integer = 0 To Rows - 2
+                If SortByValue(m, K).ToDouble = 0 Then
+                    skipcycle = True
+                    Exit For
+                End If
+
                 For I As Integer = K + 1 To Rows - 1
                     resta = m(I, K) / m(K, K)
 
@@ -312,11 +317,6 @@ Public Structure FractionsMatrix
                         m(I, L) -= resta * m(K, L)
                     Next
                 Next
-
-                If SortByValue(m, K).ToDouble = 0 Then
-                    skipcycle = True
-                    Exit For
-                End If
             Next
 
 

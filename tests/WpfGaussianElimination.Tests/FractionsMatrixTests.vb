@@ -12,6 +12,24 @@ Public Class FractionsMatrixTests
         Return m
     End Function
 
+    ' The matrix as MainWindow builds it: entries set as Double. Column 1 needs a row exchange
+    ' after column 0 is eliminated.
+    Private Shared Function WindowMatrix() As FractionsMatrix
+        Return Build({{1, 1, 0}, {1, 1, 1}, {0, 1, 1}})
+    End Function
+
+    <Fact>
+    Public Sub SolvesTheWindowsSystem()
+        Dim b = Build({{2}, {3}, {2}})
+        Dim x = WindowMatrix().GaussElimination(b)
+        Assert.Equal({"1", "1", "1"}, {x(0, 0).ToString(), x(1, 0).ToString(), x(2, 0).ToString()})
+    End Sub
+
+    <Fact>
+    Public Sub DeterminantOfTheWindowsMatrix()
+        Assert.Equal(-1.0, WindowMatrix().Det())
+    End Sub
+
     <Fact>
     Public Sub ProductInverseAndScalars()
         Dim a = Build({{1, 2}, {3, 4}})
