@@ -72,7 +72,7 @@ Public Class Fraction
                 Exit Do
             End If
             Try
-                d2 = Decimal.One / (d2 - Convert.ToInt32(d2))
+                d2 = Decimal.One / (d2 - Decimal.Truncate(d2))
             Catch ex As Exception
 
                 Exit Do

@@ -21,6 +21,12 @@ Public Class FractionTests
     End Sub
 
     <Fact>
+    Public Sub ManyDecimalPlacesGiveTheExactFraction()
+        Assert.Equal("13591409/5000000", New Fraction(2.7182818D).ToString())
+        Assert.Equal("-1234567/10000000", New Fraction(-0.1234567D).ToString())
+    End Sub
+
+    <Fact>
     Public Sub SignsMoveToTheNumerator()
         Assert.Equal("-1/2", New Fraction(2, -4).ToString())
         Assert.Equal("-2/3", (New Fraction(1, 2) / New Fraction(-3, 4)).ToString())
