@@ -118,9 +118,9 @@ Module CurveFitting
             C2.X = f.ToDouble
             f = ((New Fraction(2) * (New Fraction(Points(i).Y - Points(i + 1).Y))) / (L(i) ^ 3)) + ((Der(i, 1)) / (L(i) ^ 2)) + ((Der(i + 1, 1)) / (L(i) ^ 2))
             C2.Y = f.ToDouble
-            For j As Integer = 0 To NumberOfSplinePerLineSegment - 1
-                ' t runs from 0 to (N-1)/(N+1) of L, and t=0 reproduces Points(i). For example,
-                ' N=3 gives 0, L/4 and L/2.
+            For j As Integer = 0 To NumberOfSplinePerLineSegment
+                ' t runs from 0 to N/(N+1) of L, and t=0 reproduces Points(i). For example,
+                ' N=3 gives 0, L/4, L/2 and 3L/4.
                 Dim t As New Fraction(j, NumberOfSplinePerLineSegment + 1)
                 t *= (L(i))
                 Dim XX As Double

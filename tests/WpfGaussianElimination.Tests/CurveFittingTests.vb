@@ -15,6 +15,15 @@ Public Class CurveFittingTests
     End Sub
 
     <Fact>
+    Public Sub ParametricSplineSamplesWholeSegments()
+        ' Three points on a line: every tangent is (1, 0), so the curve is the line itself, sampled
+        ' at quarters of each chord.
+        Dim r = CurveFitting.Spline({New Point(0, 0), New Point(1, 0), New Point(2, 0)}, 3)
+        Assert.Equal({0, 0.25, 0.5, 0.75, 1, 1.25, 1.5, 1.75, 2}, r.Select(Function(p) Math.Round(p.X, 12)))
+        Assert.All(r, Sub(p) Assert.Equal(0.0, p.Y, 12))
+    End Sub
+
+    <Fact>
     Public Sub NaturalSplineSamplesBetweenThePoints()
         ' Knots -0.5, 0, 1, 2, 2.5 (the two outer ones added by Splines) give second derivatives
         ' 1.2, -3.6, 1.2 at 0, 1 and 2, so the curve passes through 0.65 at x = 0.5 and x = 1.5.
