@@ -173,8 +173,8 @@ Module CurveFitting
         Dim r As New List(Of System.Windows.Point)
 
         ' The added points lie half a step beyond each end; for example p(0)=(0,0) and p(1)=(2,4)
-        ' give (-1,-2). They put the first and last real intervals inside the range that the
-        ' evaluating Spline searches.
+        ' give (-1,-2). The natural zero second derivative then falls on them, not on the first
+        ' and last real points.
         If (polygon = False) Then '簡易メソッドでは必要
             px.Add(p(0).X - (p(1).X - p(0).X) / 2)
             py.Add(p(0).Y - (p(1).Y - p(0).Y) / 2)
@@ -244,7 +244,7 @@ Module CurveFitting
         Next
 
         '近傍が見つかるまでループ
-        For j As Integer = 1 To i - 2           ' jは配列添字
+        For j As Integer = 0 To i - 2           ' jは配列添字
             If (x >= xarray(j)) AndAlso (x < xarray(j + 1)) Then
 
                 '補間点がxとx0の間にあるとき
@@ -252,12 +252,15 @@ Module CurveFitting
                 A = x - xarray(j)
                 B = xarray(j + 1) - x
                 ' M2 is shifted by one: M2(j-1) is the second derivative at xarray(j) and M2(j)
-                ' the one at xarray(j+1). h(j+1) is the width of the interval from xarray(j) to
+                ' the one at xarray(j+1). The end points have none, as the spline is natural
+                ' there, so 0 stands in. h(j+1) is the width of the interval from xarray(j) to
                 ' xarray(j+1).
-                Spline = M2((j - 1)) * B * B * B / (6 * h(j + 1)) + _
-                       M2(j) * A * A * A / (6 * h(j + 1)) + _
-                       (yarray(j + 1) / h(j + 1) - M2(j) * h(j + 1) / 6) * A + _
-                       (yarray(j) / h(j + 1) - M2((j - 1)) * h(j + 1) / 6) * B
+                Dim M2Start As Double = If(j = 0, 0, M2((j - 1)))
+                Dim M2End As Double = If(j = i - 2, 0, M2(j))
+                Spline = M2Start * B * B * B / (6 * h(j + 1)) + _
+                       M2End * A * A * A / (6 * h(j + 1)) + _
+                       (yarray(j + 1) / h(j + 1) - M2End * h(j + 1) / 6) * A + _
+                       (yarray(j) / h(j + 1) - M2Start * h(j + 1) / 6) * B
 
             End If
         Next

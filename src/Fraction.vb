@@ -34,7 +34,7 @@ Public Class Fraction
         ' over 100.
         If s < 6 Then
             ' Find Nominator
-            f.Numerator = CInt(Convert.ToDouble(d) * Math.Pow(10, s))
+            f.Numerator = New BigInteger(Math.Round(Convert.ToDouble(d) * Math.Pow(10, s)))
 
             ' Find Denominator
             f.Denumerator = CInt(Math.Pow(10, s))
@@ -299,25 +299,28 @@ Public Class Fraction
         If (MaxDigits > digits_denumerator) And (MaxDigits > digits_numerator) Then
             res = CDbl(Numerator) / CDbl(Denumerator)
         Else
+            ' Copies are scaled, so the fraction itself keeps every digit.
+            Dim numerator_scaled As BigInteger = Numerator
+            Dim denumerator_scaled As BigInteger = Denumerator
             Dim digits_n As Integer
             Dim digits_d As Integer
             If MaxDigits < digits_numerator And MaxDigits < digits_denumerator Then
                 digits_n = digits_numerator - MaxDigits
                 digits_d = digits_denumerator - MaxDigits
-                Numerator = Numerator / Math.Pow(10, digits_n)
-                Denumerator = Denumerator / Math.Pow(10, digits_d)
-                res = CDbl(Numerator) / CDbl(Denumerator)
+                numerator_scaled = numerator_scaled / Math.Pow(10, digits_n)
+                denumerator_scaled = denumerator_scaled / Math.Pow(10, digits_d)
+                res = CDbl(numerator_scaled) / CDbl(denumerator_scaled)
                 res *= Math.Pow(10, digits_n - digits_d)
             ElseIf MaxDigits < digits_denumerator Then
                 digits_d = digits_denumerator - MaxDigits
 
-                Denumerator = Denumerator / Math.Pow(10, digits_d)
-                res = CDbl(Numerator) / CDbl(Denumerator)
+                denumerator_scaled = denumerator_scaled / Math.Pow(10, digits_d)
+                res = CDbl(numerator_scaled) / CDbl(denumerator_scaled)
                 res /= Math.Pow(10, digits_d)
             ElseIf MaxDigits < digits_numerator Then
                 digits_n = digits_numerator - MaxDigits
-                Numerator = Numerator / Math.Pow(10, digits_n)
-                res = CDbl(Numerator) / CDbl(Denumerator)
+                numerator_scaled = numerator_scaled / Math.Pow(10, digits_n)
+                res = CDbl(numerator_scaled) / CDbl(denumerator_scaled)
                 res *= Math.Pow(10, digits_n)
 
             End If

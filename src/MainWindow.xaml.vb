@@ -121,12 +121,12 @@ Class MainWindow
             'Always add 2 reference points
             x.Add(Points(0).X - (Points(1).X - Points(0).X) / 2)
             y.Add(Points(0).Y - (Points(1).Y - Points(0).Y) / 2)
-            For Each Point As Point In lst
+            For Each Point As Point In Points
                 x.Add(Point.X)
                 y.Add(Point.Y)
             Next
-            x.Add(Points(Points.Count - 1).X - Points(Points.Count - 2).X / 2 + Points(Points.Count - 1).X)
-            y.Add(Points(Points.Count - 1).Y - Points(Points.Count - 2).Y / 2 + Points(Points.Count - 1).Y)
+            x.Add(Points(Points.Count - 1).X + (Points(Points.Count - 1).X - Points(Points.Count - 2).X) / 2)
+            y.Add(Points(Points.Count - 1).Y + (Points(Points.Count - 1).Y - Points(Points.Count - 2).Y) / 2)
             Dim SplinePts As New List(Of Point)
             For i As Integer = 0 To y.Count - 1
                 SplinePts.Add(New Point(x(i), y(i)))
@@ -142,9 +142,9 @@ Class MainWindow
         Return SplinePoints
     End Function
     ''' <summary>
-    ''' Adds m points strictly between each pair of input points. Only stretches where three
-    ''' consecutive points rise strictly in X, or failing that in Y, get interpolated; any other
-    ''' stretch adds nothing.
+    ''' Returns the input points with m points added strictly between each pair. Only stretches
+    ''' where three consecutive points (for the last pair, the last three) rise strictly in X, or
+    ''' failing that in Y, get interpolated; any other stretch adds no points between its ends.
     ''' </summary>
     Function SplineCalculation(ByVal p() As Point) As Point()
         Dim _p As New List(Of Point)
@@ -152,6 +152,7 @@ Class MainWindow
         Dim yv As New List(Of Double)
         Dim xvRef As New List(Of Double)
         Dim yvRef As New List(Of Double)
+        If p.Length < 3 Then Return p
         ' Add two extra center point to ref Points Lists
         ' for sharp bends especially in polylines
         xv.Add(p(0).X - (p(1).X - p(0).X) / 2)
@@ -160,38 +161,39 @@ Class MainWindow
             xv.Add(pt.X)
             yv.Add(pt.Y)
         Next
-        xv.Add(p(p.Length - 1).X - (p(p.Length - 2).X + p(p.Length - 1).X) / 2)
-        yv.Add(p(p.Length - 1).Y - (p(p.Length - 2).Y + p(p.Length - 1).Y) / 2)
+        xv.Add(p(p.Length - 1).X + (p(p.Length - 1).X - p(p.Length - 2).X) / 2)
+        yv.Add(p(p.Length - 1).Y + (p(p.Length - 1).Y - p(p.Length - 2).Y) / 2)
 
-        If p.Length < 3 Then Return p
         ' Number of points to be interpolated between each pair of original points
         Dim m As Integer = 20
 
-        ' Only the first input point is added directly; later input points appear only as
-        ' interpolated neighbours.
+        ' Each later input point is added after the points interpolated before it.
         _p.Add(p(0))
 
         ' Interpolate between all original points
         For i As Integer = 0 To p.Length - 1
             Dim sp As Point() = {}
-            If i <= p.Length - 3 Then
+            If i <= p.Length - 2 Then
+                Dim k As Integer = Math.Min(i, p.Length - 3)
                 'Calculation and Shifting (every 3 point calculation) 
-                If p(i).X < p(i + 1).X And p(i + 1).X < p(i + 2).X Then
+                If p(k).X < p(k + 1).X And p(k + 1).X < p(k + 2).X Then
                     For j As Integer = 1 To m
                         ' The j / (m + 1) fractions run from 1/21 to 20/21, so neither end point
                         ' is repeated. From X = 0 to X = 21, j = 1 gives X = 1.
                         _p.Add(New Point((p(i + 1).X - p(i).X) * j / (m + 1) + p(i).X, CurveFitting.Spline(xv.ToArray, yv.ToArray, (p(i + 1).X - p(i).X) * j / (m + 1) + p(i).X)))
                     Next
-                ElseIf p(i).Y < p(i + 1).Y And p(i + 1).Y < p(i + 2).Y Then
+                ElseIf p(k).Y < p(k + 1).Y And p(k + 1).Y < p(k + 2).Y Then
                     p = CurveFitting.ShiftXY(p)
+                    xv.Clear()
+                    yv.Clear()
                     xv.Add(p(0).X - (p(1).X - p(0).X) / 2)
                     yv.Add(p(0).Y - (p(1).Y - p(0).Y) / 2)
                     For Each pt As Point In p
                         xv.Add(pt.X)
                         yv.Add(pt.Y)
                     Next
-                    xv.Add(p(p.Length - 1).X - (p(p.Length - 2).X + p(p.Length - 1).X) / 2)
-                    yv.Add(p(p.Length - 1).Y - (p(p.Length - 2).Y + p(p.Length - 1).Y) / 2)
+                    xv.Add(p(p.Length - 1).X + (p(p.Length - 1).X - p(p.Length - 2).X) / 2)
+                    yv.Add(p(p.Length - 1).Y + (p(p.Length - 1).Y - p(p.Length - 2).Y) / 2)
 
                     Dim ptList As New List(Of Point)
                     For j As Integer = 1 To m
@@ -202,15 +204,18 @@ Class MainWindow
                         _p.Add(pt)
                     Next
                     p = CurveFitting.ShiftXY(p)
+                    xv.Clear()
+                    yv.Clear()
                     xv.Add(p(0).X - (p(1).X - p(0).X) / 2)
                     yv.Add(p(0).Y - (p(1).Y - p(0).Y) / 2)
                     For Each pt As Point In p
                         xv.Add(pt.X)
                         yv.Add(pt.Y)
                     Next
-                    xv.Add(p(p.Length - 1).X - (p(p.Length - 2).X + p(p.Length - 1).X) / 2)
-                    yv.Add(p(p.Length - 1).Y - (p(p.Length - 2).Y + p(p.Length - 1).Y) / 2)
+                    xv.Add(p(p.Length - 1).X + (p(p.Length - 1).X - p(p.Length - 2).X) / 2)
+                    yv.Add(p(p.Length - 1).Y + (p(p.Length - 1).Y - p(p.Length - 2).Y) / 2)
                 End If
+                _p.Add(p(i + 1))
             End If
         Next
         Return _p.ToArray

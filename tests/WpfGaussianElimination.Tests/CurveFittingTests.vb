@@ -38,6 +38,11 @@ Public Class CurveFittingTests
         Dim ys = CurveFitting.Spline({-0.5, 0, 1, 2, 2.5}, {-0.5, 0, 1, 0, -0.5}, {0.5, 1.5})
         Assert.Equal(0.65, ys(0), 12)
         Assert.Equal(0.65, ys(1), 12)
+
+        ' Without the added knots the ends are natural: second derivatives 0, -3, 0.
+        Dim closed = CurveFitting.Splines({New Point(0, 0), New Point(1, 1), New Point(2, 0)}, 1, True)
+        Assert.Equal(0.6875, closed(1).Y, 12)
+        Assert.Equal(0.6875, closed(3).Y, 12)
     End Sub
 
 End Class

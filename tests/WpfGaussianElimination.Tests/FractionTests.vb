@@ -18,6 +18,11 @@ Public Class FractionTests
         Assert.Equal(0.625, New Fraction(5, 8).ToDouble())
         Assert.Equal(1.25, New Fraction(1.25D).ToDouble())
         Assert.Equal(-0.75, New Fraction(-0.75).ToDouble())
+        Assert.Equal(30000.12345, New Fraction(30000.12345).ToDouble())
+        ' Parts past 307 digits are scaled down for the Double only; the fraction keeps them.
+        Dim big As New Fraction(3 * BigInteger.Pow(10, 320) + 1, BigInteger.Pow(10, 320))
+        Assert.Equal(3.0, big.ToDouble())
+        Assert.Equal(3 * BigInteger.Pow(10, 320) + 1, big.Numerator)
     End Sub
 
     <Fact>
