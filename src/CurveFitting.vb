@@ -69,7 +69,6 @@ Module CurveFitting
                 RHS(i, 1) = ((New Fraction(3, 2)) / L(i)) * New Fraction(Points(i + 1).Y - Points(i).Y)
             ElseIf (i = Points.Length - 1) Then
                 RHS(i, 0) = ((New Fraction(6) / L(i - 1))) * New Fraction(Points(i).X - Points(i - 1).X)
-                Dim d As Double = RHS(i, 0).ToDouble
                 RHS(i, 1) = ((New Fraction(6) / L(i - 1))) * New Fraction(Points(i).Y - Points(i - 1).Y)
             Else
                 RHS(i, 0) = ((New Fraction(3)) / (L(i - 1) * L(i))) * (L(i - 1) ^ 2 * New Fraction(Points(i + 1).X - Points(i).X) + (L(i) ^ 2) * New Fraction(Points(i).X - Points(i - 1).X))
@@ -105,8 +104,6 @@ Module CurveFitting
             P2.X = Der(i, 0).todouble
             P2.Y = Der(i, 1).todouble
             Dim f As New Fraction
-            Dim g As New Fraction
-            Dim h As New Fraction
             ' These are Hermite coefficients over parameter length L. C1 = 3Δ/L² - (2D(i) +
             ' D(i+1))/L and C2 = -2Δ/L³ + (D(i) + D(i+1))/L², where Δ is the coordinate difference
             ' and D the solved tangents.
@@ -149,7 +146,6 @@ Module CurveFitting
 
     Private Function GetDistance(ByVal p1 As System.Windows.Point, ByVal p2 As System.Windows.Point) As Double
         Dim X As Double = Math.Sqrt(Math.Pow(p1.X - p2.X, 2) + Math.Pow(p1.Y - p2.Y, 2))
-        Dim v As New Fraction(X)
         Return X
     End Function
 

@@ -23,8 +23,6 @@ Public Class Fraction
     End Sub
 
     Public Sub New(d As Decimal)
-        Dim d2 As Decimal = d
-
         Dim f As New Fraction
 
         ' Check for Scale-property and save in integer s.
@@ -204,7 +202,7 @@ Public Class Fraction
         Dim n_N1 As New Fraction
         Dim n_N2 As New Fraction
         n_N1.Numerator = N1 * N2.Denumerator
-        n_N1.Denumerator = 1 * N2.Denumerator
+        n_N1.Denumerator = N2.Denumerator
         n_N2.Numerator = N2.Numerator
         n_N2.Denumerator = N2.Denumerator
 

@@ -34,8 +34,6 @@ Public Structure FractionsMatrix
     ''' </summary>
     Public Shared Function SortByValue(ByVal A As FractionsMatrix, ByVal b As FractionsMatrix, ByVal index As Integer) As Fraction
         Dim m As Integer = A.Rows
-        Dim I As Integer = index
-        Dim tmp As Double = 0
         Dim J As Integer = index
 
         Do
@@ -57,8 +55,6 @@ Public Structure FractionsMatrix
     Public Shared Function SortByValue(ByVal A As FractionsMatrix, ByVal index As Integer) As Fraction
         Dim m As Integer = A.Rows
 
-        Dim I As Integer = index
-        Dim tmp As Double = 0
         Dim J As Integer = index
         Do
             If Math.Abs(A(J, index).ToDouble) < Math.Abs(A(J + 1, index).ToDouble) Then
@@ -286,7 +282,6 @@ Public Structure FractionsMatrix
         Next
 
         Dim resta As New Fraction
-        Dim restb As New Fraction
         Dim skipcycle As Boolean = False
 
         For J As Integer = 0 To Rows - 1
@@ -419,11 +414,9 @@ Public Structure FractionsMatrix
         For I As Integer = 0 To a.Rows - 1
             For J As Integer = 0 To b.Cols - 1
                 For K As Integer = 0 To b.Rows - 1
-                    Dim B1 As Integer = I
-                    Dim B2 As Integer = J
                     ' result starts at zero, so this sums a(I,K)*b(K,J). For example, row (1,2)
                     ' times column (3,4) gives 11.
-                    result(B1, B2) += a(I, K) * b(K, J)
+                    result(I, J) += a(I, K) * b(K, J)
                 Next
             Next
         Next

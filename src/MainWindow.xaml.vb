@@ -150,8 +150,6 @@ Class MainWindow
         Dim _p As New List(Of Point)
         Dim xv As New List(Of Double)
         Dim yv As New List(Of Double)
-        Dim xvRef As New List(Of Double)
-        Dim yvRef As New List(Of Double)
         If p.Length < 3 Then Return p
         ' Add two extra center point to ref Points Lists
         ' for sharp bends especially in polylines
@@ -172,7 +170,6 @@ Class MainWindow
 
         ' Interpolate between all original points
         For i As Integer = 0 To p.Length - 1
-            Dim sp As Point() = {}
             If i <= p.Length - 2 Then
                 Dim k As Integer = Math.Min(i, p.Length - 3)
                 'Calculation and Shifting (every 3 point calculation) 
