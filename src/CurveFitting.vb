@@ -91,12 +91,6 @@ Module CurveFitting
 
         Dim Der As FractionsMatrix
         Der = LHS.Inverse * RHS
-        Dim Derivatives As New FractionsMatrix(Der.Rows, Der.Cols)
-        For i As Integer = 0 To Der.Rows - 1
-            For k As Integer = 0 To Der.Cols - 1
-                Derivatives(i, k) = LHS.Inverse(i, k).todouble
-            Next
-        Next
         Dim PointsL As New List(Of System.Windows.Point)
         For i As Integer = 0 To Points.Length - 2
             Dim P1, P2, C1, C2 As New System.Windows.Point
