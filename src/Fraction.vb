@@ -57,7 +57,7 @@ Public Class Fraction
     ''' when the remainder has no fractional part left to invert (the division throws), or after 21
     ''' terms.
     ''' </summary>
-    Private Function GetFraction(ByVal d As Decimal) As Object
+    Private Function GetFraction(ByVal d As Decimal) As Fraction
 
         Dim d2 As Decimal = d
         Dim AL As New List(Of BigInteger)
