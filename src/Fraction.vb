@@ -268,17 +268,15 @@ Public Class Fraction
         ' Reduces in place and returns the same object, so callers should pass a fraction they
         ' own. The gcd is 0 only for 0/0, which is left alone to avoid dividing by zero. After one
         ' division the gcd is 1, so the loop runs at most twice: 6/4 becomes 3/2.
-        Dim n As BigInteger = 0
         Dim gcd As BigInteger = New BigInteger
         Do
             gcd = BigInteger.GreatestCommonDivisor(FratNumber.Numerator, FratNumber.Denumerator)
             If gcd = 0 Then
                 Exit Do
             End If
-            n = gcd
-            FratNumber.Numerator /= n
-            FratNumber.Denumerator /= n
-            If n = 1 Then
+            FratNumber.Numerator /= gcd
+            FratNumber.Denumerator /= gcd
+            If gcd = 1 Then
                 Exit Do
             End If
         Loop

@@ -253,9 +253,7 @@ Class MainWindow
         A(2, 0) = CDbl(Matrix3_1.Text)
         A(2, 1) = CDbl(MAtrix3_2.Text)
         A(2, 2) = CDbl(Matrix3_3.Text)
-        Dim xx As Double
-        xx = A.Det
 
-        MessageBox.Show(CStr(xx))
+        MessageBox.Show(CStr(A.Det))
     End Sub
 End Class
